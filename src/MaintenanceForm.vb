@@ -44,8 +44,8 @@ Public Class MaintenanceForm
     Dim _dbDirPath As String = ""
     Dim _dbOutputPath As String = ""
     ''' <summary>
-    ''' Stamped at the start of DoWork and shared by the CreateInfo log and the Error file of the
-    ''' same run.
+    ''' Stamped before an existing SharedData is emptied and again at the start of DoWork, and
+    ''' shared by the CreateInfo log and the Error file of the same run.
     ''' </summary>
     Dim _execDateStr As String = ""
     ''' <summary>
@@ -113,6 +113,7 @@ Public Class MaintenanceForm
             End If
 
             ' The first file that cannot be deleted aborts the run and leaves the rest in place.
+            _execDateStr = DateTime.Now.ToString("yyyyMMddHHmmss")
             For Each pStrFile In Directory.GetFiles(_dbOutputPath)
                 Try
                     File.Delete(pStrFile)
@@ -257,9 +258,9 @@ Public Class MaintenanceForm
                             cVersion = cResReader("ItemValue")
                         End While
 
-                        ' Versions are compared as strings; between "2.1" and "2.0", "2.0" is
-                        ' kept.
-                        If String.IsNullOrEmpty(version) OrElse version > cVersion Then
+                        ' Versions are compared part by part as numbers; between "10.0" and "9.0",
+                        ' "9.0" is kept.
+                        If String.IsNullOrEmpty(version) OrElse New Version(version) > New Version(cVersion) Then
                             version = cVersion
                         End If
 
@@ -277,9 +278,10 @@ Public Class MaintenanceForm
                     'Reportsフォルダ、AyumiImageフォルダ
 
                     Dim query2 = From fi In zip.Entries
-                                 Where fi.FullName.Contains(REPORTS_FOLDER_NAME) OrElse fi.FullName.Contains(IMAGE_FOLDER_NAME)
+                                 Where fi.Name <> "" AndAlso (fi.FullName.Contains(REPORTS_FOLDER_NAME) OrElse fi.FullName.Contains(IMAGE_FOLDER_NAME))
 
-                    ' An archive with no Reports or AyumiImage entries adds nothing to Ayumi.
+                    ' Folder entries have no name and are skipped; an archive with no Reports or
+                    ' AyumiImage files adds nothing to Ayumi.
                     If Not query2 Is Nothing AndAlso query2.Count > 0 Then
 
                         Dim ayumiFolder = _dbOutputPath + Path.DirectorySeparatorChar + AYUMI_FOLDER_NAME
@@ -426,7 +428,7 @@ Public Class MaintenanceForm
                 sw.Close()
             End If
 
-            Throw ex
+            Throw
 
         End Try
 

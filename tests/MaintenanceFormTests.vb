@@ -43,7 +43,7 @@ Public Class MaintenanceFormTests
     ''' <summary>
     ''' A class archive made from Database/CResult.sdf: its version, term settings, the school (name
     ''' encrypted as the class database holds it) with teacher T1, the unreferenced teacher T9, and
-    ''' one report and one image file.
+    ''' a Reports folder entry with one report file, and one image file.
     ''' </summary>
     Private Sub MakeArchive(form As MaintenanceForm, name As String, version As String, Optional withDb As Boolean = True)
         Dim sdf = Path.Combine(_root, "CResult_IO.sdf")
@@ -64,6 +64,7 @@ Public Class MaintenanceFormTests
             If withDb Then
                 zip.CreateEntryFromFile(sdf, "Data/CResult_IO.sdf")
             End If
+            zip.CreateEntry("Reports/")
             zip.CreateEntry("Reports/report" & version & ".txt")
             zip.CreateEntry("AyumiImage/image" & version & ".png")
         End Using
