@@ -1094,10 +1094,10 @@ Public Class MaintenanceForm
         Dim buf As Byte() = GetBytes(text)
         ' Works on two-byte units; GetBytes always returns an even length, so buf(i + 1) exists.
         For i As Integer = 0 To buf.Length - 1 Step 2
-            Dim E2 As UInt32 = EE(buf(i), buf(i + 1))
+            Dim word As UInt32 = CryptWord(buf(i), buf(i + 1))
 
-            buf(i + 0) = CType(E2 Mod 256, Byte)
-            buf(i + 1) = CType(E2 \ 256, Byte)
+            buf(i) = CType(word Mod 256, Byte)
+            buf(i + 1) = CType(word \ 256, Byte)
         Next
 
         ' Reads the bytes back as UTF-16LE, the same layout GetBytes wrote.
@@ -1113,7 +1113,7 @@ Public Class MaintenanceForm
         For i As Integer = 0 To chars.Length - 1
             Dim n As Integer = AscW(chars(i))
 
-            buf(i * 2 + 0) = CType(n Mod 256, Byte)
+            buf(i * 2) = CType(n Mod 256, Byte)
             buf(i * 2 + 1) = CType(n \ 256, Byte)
         Next
 
@@ -1121,11 +1121,11 @@ Public Class MaintenanceForm
     End Function
 
     '暗号化と復号化に使用するメソッド
-    Private Function EE(b1 As Byte, b2 As Byte) As UInt32
+    Private Function CryptWord(b1 As Byte, b2 As Byte) As UInt32
         ' Joins the two bytes into one 16-bit value and XORs it with a fixed mask. XOR undoes
         ' itself, so the same call both encrypts and decrypts, and the result still fits in 16
         ' bits.
-        Return (CType(b1 + b2 * 256, UInt32)) Xor CType(0, UInt32) Xor CType(&HABCE, UInt32)
+        Return CType(b1 + b2 * 256, UInt32) Xor CType(&HABCE, UInt32)
     End Function
 
     '出力フォルダにSharedDataを出力するチェックボックス
