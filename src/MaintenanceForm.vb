@@ -56,23 +56,23 @@ Public Class MaintenanceForm
 
 
     Private Sub BtnBackupFolderSelector_Click(sender As Object, e As EventArgs) Handles BtnBackupFolderSelector.Click
-        Dim pStrFolder As New FolderSelectDialog With {
+        Dim folderDialog As New FolderSelectDialog With {
             .Title = "フォルダを指定してください。"
         }
 
-        If pStrFolder.ShowDialog() = DialogResult.OK Then
-            TxtBackupFolderPath.Text = pStrFolder.Path
+        If folderDialog.ShowDialog() = DialogResult.OK Then
+            TxtBackupFolderPath.Text = folderDialog.Path
         End If
 
     End Sub
 
     Private Sub BtnOutputFolderSelector_Click(sender As Object, e As EventArgs) Handles BtnOutputFolderSelector.Click
-        Dim pStrFolder As New FolderSelectDialog With {
+        Dim folderDialog As New FolderSelectDialog With {
             .Title = "フォルダを指定してください。"
         }
 
-        If pStrFolder.ShowDialog() = DialogResult.OK Then
-            TxtOutputFolderPath.Text = pStrFolder.Path
+        If folderDialog.ShowDialog() = DialogResult.OK Then
+            TxtOutputFolderPath.Text = folderDialog.Path
         End If
     End Sub
 
@@ -200,7 +200,7 @@ Public Class MaintenanceForm
             ' folder again.
             Dim query = From f In Directory.GetFiles(_dbDirPath)
                         Where Regex.IsMatch(f, REGEXP_BACKUP_FILE1) OrElse Regex.IsMatch(f, REGEXP_BACKUP_FILE2)
-            Dim fileSize As Integer = query.Count
+            Dim fileCount As Integer = query.Count
             Dim curSize As Integer = 0
             Dim schoolInfo As List(Of String) = Nothing
 
@@ -271,7 +271,7 @@ Public Class MaintenanceForm
 
                     index += 1
 
-                    curSize += Math.Floor(10 / fileSize)
+                    curSize += Math.Floor(10 / fileCount)
                     backgroundWorker.ReportProgress(curSize)
 
                     'ここからAyumiフォルダの処理
@@ -339,13 +339,13 @@ Public Class MaintenanceForm
                                 schoolInfo = GetSchoolInfo(cResConn)
                             End If
 
-                            curSize += Math.Floor(10 / fileSize)
+                            curSize += Math.Floor(10 / fileCount)
                             backgroundWorker.ReportProgress(curSize)
 
                             'CResult_IO.sdf → AResult_FormatMaster.sdf
                             CopyToAResult(aResConn, cResConn)
 
-                            curSize += Math.Floor(10 / fileSize)
+                            curSize += Math.Floor(10 / fileCount)
                             backgroundWorker.ReportProgress(curSize)
 
                             'CResult_IO.sdf → ConstMaster.sdf
@@ -354,7 +354,7 @@ Public Class MaintenanceForm
                             '操作区分、生徒がいなくなった場合⇒ジャンプ先の特別処理
                             UpdateRM_TBL_0002(constConn, cResConn)
 
-                            curSize += Math.Floor(10 / fileSize)
+                            curSize += Math.Floor(10 / fileCount)
                             backgroundWorker.ReportProgress(curSize)
 
                             ' Read on the worker thread; its state is whatever it was when the run
@@ -368,7 +368,7 @@ Public Class MaintenanceForm
                             ' The steps above must run in this order. Teacher codes are rewritten
                             ' before the masters are copied into AResult.sdf, so merged rows carry
                             ' the per-class code.
-                            curSize += Math.Floor(55 / fileSize)
+                            curSize += Math.Floor(55 / fileCount)
                             backgroundWorker.ReportProgress(curSize)
 
                             cResConn.Close()
