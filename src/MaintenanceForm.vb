@@ -919,8 +919,6 @@ Public Class MaintenanceForm
     Private Sub UpdateRM_TBL_0002(constConn As SqlCeConnection, cResConn As SqlCeConnection)
 
         Dim sql As String = ""
-
-        sql = ""
         sql &= " SELECT"
         sql &= "   *"
         sql &= " FROM"
@@ -979,8 +977,6 @@ Public Class MaintenanceForm
     Private Sub InsertET_TBL_0001(constConn As SqlCeConnection, cResConn As SqlCeConnection)
 
         Dim sql As String = ""
-
-        sql = ""
         sql &= " SELECT"
         sql &= "   *"
         sql &= " FROM"
